@@ -1,0 +1,170 @@
+Namespace EvvoVan
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class KsiegFakturXLS
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.btnImport = New System.Windows.Forms.Button()
+        Me.btnOpenFile = New System.Windows.Forms.Button()
+        Me.pageMain = New System.Windows.Forms.TabControl()
+        Me.tsKontrahenci = New System.Windows.Forms.TabPage()
+        Me.grdKontrahenci = New System.Windows.Forms.DataGridView()
+        Me.tsFaktury = New System.Windows.Forms.TabPage()
+        Me.grdPozycje = New System.Windows.Forms.DataGridView()
+        Me.grdFaktury = New System.Windows.Forms.DataGridView()
+        Me.Panel1.SuspendLayout()
+        Me.pageMain.SuspendLayout()
+        Me.tsKontrahenci.SuspendLayout()
+        CType(Me.grdKontrahenci, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.tsFaktury.SuspendLayout()
+        CType(Me.grdPozycje, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.grdFaktury, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'Panel1
+        '
+        Me.Panel1.Controls.Add(Me.btnImport)
+        Me.Panel1.Controls.Add(Me.btnOpenFile)
+        Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.Panel1.Location = New System.Drawing.Point(0, 340)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(543, 32)
+        Me.Panel1.TabIndex = 2
+        '
+        'btnImport
+        '
+        Me.btnImport.Enabled = False
+        Me.btnImport.Location = New System.Drawing.Point(325, 3)
+        Me.btnImport.Name = "btnImport"
+        Me.btnImport.Size = New System.Drawing.Size(215, 23)
+        Me.btnImport.TabIndex = 1
+        Me.btnImport.Text = "Księguj"
+        Me.btnImport.UseVisualStyleBackColor = True
+        '
+        'btnOpenFile
+        '
+        Me.btnOpenFile.Location = New System.Drawing.Point(3, 3)
+        Me.btnOpenFile.Name = "btnOpenFile"
+        Me.btnOpenFile.Size = New System.Drawing.Size(301, 23)
+        Me.btnOpenFile.TabIndex = 0
+        Me.btnOpenFile.Text = "Otwórz pliki XLS"
+        Me.btnOpenFile.UseVisualStyleBackColor = True
+        '
+        'pageMain
+        '
+        Me.pageMain.Controls.Add(Me.tsKontrahenci)
+        Me.pageMain.Controls.Add(Me.tsFaktury)
+        Me.pageMain.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pageMain.Location = New System.Drawing.Point(0, 0)
+        Me.pageMain.Name = "pageMain"
+        Me.pageMain.SelectedIndex = 0
+        Me.pageMain.Size = New System.Drawing.Size(543, 340)
+        Me.pageMain.TabIndex = 3
+        '
+        'tsKontrahenci
+        '
+        Me.tsKontrahenci.Controls.Add(Me.grdKontrahenci)
+        Me.tsKontrahenci.Location = New System.Drawing.Point(4, 22)
+        Me.tsKontrahenci.Name = "tsKontrahenci"
+        Me.tsKontrahenci.Padding = New System.Windows.Forms.Padding(3)
+        Me.tsKontrahenci.Size = New System.Drawing.Size(535, 314)
+        Me.tsKontrahenci.TabIndex = 0
+        Me.tsKontrahenci.Text = "Kontrahenci"
+        Me.tsKontrahenci.UseVisualStyleBackColor = True
+        '
+        'grdKontrahenci
+        '
+        Me.grdKontrahenci.AllowUserToAddRows = False
+        Me.grdKontrahenci.AllowUserToDeleteRows = False
+        Me.grdKontrahenci.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.grdKontrahenci.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.grdKontrahenci.Location = New System.Drawing.Point(3, 3)
+        Me.grdKontrahenci.Name = "grdKontrahenci"
+        Me.grdKontrahenci.ReadOnly = True
+        Me.grdKontrahenci.Size = New System.Drawing.Size(529, 308)
+        Me.grdKontrahenci.TabIndex = 0
+        '
+        'tsFaktury
+        '
+        Me.tsFaktury.Controls.Add(Me.grdPozycje)
+        Me.tsFaktury.Controls.Add(Me.grdFaktury)
+        Me.tsFaktury.Location = New System.Drawing.Point(4, 22)
+        Me.tsFaktury.Name = "tsFaktury"
+        Me.tsFaktury.Padding = New System.Windows.Forms.Padding(3)
+        Me.tsFaktury.Size = New System.Drawing.Size(535, 314)
+        Me.tsFaktury.TabIndex = 2
+        Me.tsFaktury.Text = "Faktury"
+        Me.tsFaktury.UseVisualStyleBackColor = True
+        '
+        'grdPozycje
+        '
+        Me.grdPozycje.AllowUserToAddRows = False
+        Me.grdPozycje.AllowUserToDeleteRows = False
+        Me.grdPozycje.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.grdPozycje.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.grdPozycje.Location = New System.Drawing.Point(3, 153)
+        Me.grdPozycje.Name = "grdPozycje"
+        Me.grdPozycje.ReadOnly = True
+        Me.grdPozycje.Size = New System.Drawing.Size(529, 158)
+        Me.grdPozycje.TabIndex = 2
+        '
+        'grdFaktury
+        '
+        Me.grdFaktury.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.grdFaktury.Dock = System.Windows.Forms.DockStyle.Top
+        Me.grdFaktury.Location = New System.Drawing.Point(3, 3)
+        Me.grdFaktury.Name = "grdFaktury"
+        Me.grdFaktury.Size = New System.Drawing.Size(529, 150)
+        Me.grdFaktury.TabIndex = 0
+        '
+        'KsiegFakturXLS
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(543, 372)
+        Me.Controls.Add(Me.pageMain)
+        Me.Controls.Add(Me.Panel1)
+        Me.Name = "KsiegFakturXLS"
+        Me.Text = "Ksiegowanie Faktur XLS"
+        Me.Panel1.ResumeLayout(False)
+        Me.pageMain.ResumeLayout(False)
+        Me.tsKontrahenci.ResumeLayout(False)
+        CType(Me.grdKontrahenci, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.tsFaktury.ResumeLayout(False)
+        CType(Me.grdPozycje, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.grdFaktury, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents btnImport As Button
+    Friend WithEvents btnOpenFile As Button
+    Friend WithEvents pageMain As TabControl
+    Friend WithEvents tsKontrahenci As TabPage
+    Friend WithEvents grdKontrahenci As DataGridView
+    Friend WithEvents tsFaktury As TabPage
+    Friend WithEvents grdPozycje As DataGridView
+    Friend WithEvents grdFaktury As DataGridView
+End Class
+End Namespace

@@ -1,0 +1,20 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace EvvoVan
+{
+    /// <summary>
+    /// Kernel32 imports for loading a library at run time and resolving exports by name.
+    /// </summary>
+    internal static class NativeMethods
+    {
+        [DllImport("kernel32.dll")]
+        public static extern IntPtr LoadLibrary(string dllToLoad);
+
+        [DllImport("kernel32.dll")]
+        public static extern IntPtr GetProcAddress(IntPtr hModule, string procedureName);
+
+        [DllImport("kernel32.dll")]
+        public static extern bool FreeLibrary(IntPtr hModule);
+    }
+}
