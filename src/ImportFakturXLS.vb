@@ -47,7 +47,7 @@ Public Class ImportFakturXLS
         Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quarebex\\EvvoVan")
         If regKey IsNot Nothing Then
             Try
-                fSourceFolder = CStr(regKey.GetValue("DemoXLSLastPath"))
+                fSourceFolder = CStr(regKey.GetValue("DemoXLSLastPath", fSourceFolder))
             Catch
             End Try
         End If

@@ -40,7 +40,7 @@ Public Class KsiegFakturXLS
         Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Quarebex\" & "\EvvoVan")
         If (rkey IsNot Nothing) Then
             Try
-                fSourceFolder = CStr(rkey.GetValue("DemoXLSLastPath"))
+                fSourceFolder = CStr(rkey.GetValue("DemoXLSLastPath", fSourceFolder))
             Catch
             End Try
         End If

@@ -1,0 +1,23 @@
+# make test: builds the stand-ins, the program, its C# library and the tests, then runs the tests.
+# make start: builds the stand-ins and the program, then starts it (it needs a display).
+STUBS := $(CURDIR)/stubs/bin
+APP := src/bin/Debug/net48/App.exe
+TESTS := tests/bin/Debug/net48/Tests.dll
+XUNIT = $(shell dotnet nuget locals global-packages -l | sed 's/^[^/]*//')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+RUN := LD_LIBRARY_PATH=$(STUBS) MONO_IOMAP=all
+
+.PHONY: stubs test start
+
+stubs:
+	mkdir -p $(STUBS)
+	gcc -shared -fPIC -o $(STUBS)/libkernel32.so stubs/kernel32.c -ldl
+	gcc -shared -fPIC -o $(STUBS)/TorviliaApi.dll stubs/TorviliaApi.c $$(pkg-config --cflags --libs libxml-2.0)
+
+test: stubs
+	dotnet build src/CSharp/EvvoVan.CSharp.csproj
+	dotnet build tests/Tests.vbproj
+	HOME=$$(mktemp -d) $(RUN) xvfb-run -a mono $(XUNIT) $(TESTS) -parallel none
+
+start: stubs
+	dotnet build src/App.vbproj
+	$(RUN) mono $(APP)
