@@ -146,6 +146,7 @@ Partial Class ImportFakturXLS
         '
         'grdFaktury
         '
+        Me.grdFaktury.AllowUserToAddRows = False
         Me.grdFaktury.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.grdFaktury.Dock = System.Windows.Forms.DockStyle.Top
         Me.grdFaktury.Location = New System.Drawing.Point(3, 3)

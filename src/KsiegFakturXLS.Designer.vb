@@ -130,6 +130,7 @@ Partial Class KsiegFakturXLS
         '
         'grdFaktury
         '
+        Me.grdFaktury.AllowUserToAddRows = False
         Me.grdFaktury.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.grdFaktury.Dock = System.Windows.Forms.DockStyle.Top
         Me.grdFaktury.Location = New System.Drawing.Point(3, 3)
