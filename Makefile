@@ -2,8 +2,7 @@
 # make start: builds the stand-ins and the program, then starts it (it needs a display).
 STUBS := $(CURDIR)/stubs/bin
 APP := src/bin/Debug/net48/App.exe
-TESTS := tests/bin/Debug/net48/Tests.dll
-XUNIT = $(shell dotnet nuget locals global-packages -l | sed 's/^[^/]*//')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+TESTS := tests/bin/Debug/net48
 RUN := LD_LIBRARY_PATH=$(STUBS) MONO_IOMAP=all
 
 .PHONY: stubs test start
@@ -16,7 +15,7 @@ stubs:
 test: stubs
 	dotnet build src/CSharp/EvvoVan.CSharp.csproj
 	dotnet build tests/Tests.vbproj
-	HOME=$$(mktemp -d) $(RUN) xvfb-run -a mono $(XUNIT) $(TESTS) -parallel none
+	HOME=$$(mktemp -d) $(RUN) timeout 900 xvfb-run -a mono $(TESTS)/xunit.console.exe $(TESTS)/Tests.dll -parallel none
 
 start: stubs
 	dotnet build src/App.vbproj

@@ -44,7 +44,7 @@ Public Class ImportFakturXLS
         pageMain_Selected(Nothing, Nothing)
 
         fSourceFolder = System.Windows.Forms.Application.StartupPath
-        Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quarebex\\EvvoVan")
+        Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quarebex\EvvoVan")
         If regKey IsNot Nothing Then
             Try
                 fSourceFolder = CStr(regKey.GetValue("DemoXLSLastPath", fSourceFolder))

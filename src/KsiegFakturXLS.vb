@@ -37,7 +37,7 @@ Public Class KsiegFakturXLS
         pageMain_Selected(Nothing, Nothing)
         fSourceFolder = Application.StartupPath
 
-        Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Quarebex\" & "\EvvoVan")
+        Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Quarebex\" & "EvvoVan")
         If (rkey IsNot Nothing) Then
             Try
                 fSourceFolder = CStr(rkey.GetValue("DemoXLSLastPath", fSourceFolder))
