@@ -3,7 +3,7 @@
 STUBS := $(CURDIR)/stubs/bin
 APP := src/bin/Debug/net48/App.exe
 TESTS := tests/bin/Debug/net48
-RUN := LD_LIBRARY_PATH=$(STUBS) MONO_IOMAP=all
+RUN := LD_LIBRARY_PATH=$(STUBS)
 
 .PHONY: stubs test start
 
