@@ -50,6 +50,7 @@ Public Class ImportFakturXLS
                 fSourceFolder = CStr(regKey.GetValue("DemoXLSLastPath", fSourceFolder))
             Catch
             End Try
+            regKey.Close()
         End If
         ' This keeps exactly one trailing separator, e.g. "C:\Data\\" and "C:\Data" both become
         ' "C:\Data\".
@@ -110,11 +111,11 @@ Public Class ImportFakturXLS
     End Sub
 
     ''' <summary>
-    ''' The items are reloaded from the workbook every time a row is entered. tblFaktury must
-    ''' already be loaded.
+    ''' The items are reloaded from the workbook every time a row is entered. The number is read
+    ''' from the grid's own row, which follows the grid's sort order.
     ''' </summary>
     Private Sub grdFaktury_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles grdFaktury.RowEnter
-        Dim fnr As String = tblFaktury.Rows.Item(e.RowIndex).Item("Numer").ToString
+        Dim fnr As String = grdFaktury.Rows(e.RowIndex).Cells("Numer").Value.ToString
         Dim sql As String
         ' Single quotes are doubled so a number such as O'1 stays inside the literal as 'O''1'.
         ' ImportFaktur builds the same query, so both must be kept in sync.
@@ -155,14 +156,15 @@ Public Class ImportFakturXLS
         If (Not tsAsortymenty.Enabled) Then tsAsortymenty.Text &= " - Brak plików"
 
         If tsFaktury.Enabled Then
-            ' If loading fails, the tab stays enabled with its caption marked, and the table field
-            ' keeps whatever it held before.
+            ' If loading fails, the caption is marked and the tab disabled, so the table left from
+            ' an earlier folder cannot be imported.
             Try
                 tblFaktury = (New ExcelReader(fSourceFolder & CFakturyFN)).GetDataTable("select * from [Arkusz 1$]")
                 grdFaktury.DataSource = tblFaktury
                 grdFaktury.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader)
             Catch
                 tsFaktury.Text &= " - nie mogę otworzyć"
+                tsFaktury.Enabled = False
             End Try
         End If
 
@@ -173,6 +175,7 @@ Public Class ImportFakturXLS
                 grdKontrahenci.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader)
             Catch
                 tsKontrahenci.Text &= " - nie mogę otworzyć"
+                tsKontrahenci.Enabled = False
             End Try
         End If
 
@@ -183,6 +186,7 @@ Public Class ImportFakturXLS
                 grdAsortymenty.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader)
             Catch
                 tsAsortymenty.Text &= " - nie mogę otworzyć"
+                tsAsortymenty.Enabled = False
             End Try
         End If
 
@@ -191,7 +195,7 @@ Public Class ImportFakturXLS
         pageMain.SelectedTab = tsKontrahenci
         pageMain_Selected(Nothing, Nothing)
 
-        ' The folder is remembered only when at least one tab found its file. It is stored without
+        ' The folder is remembered only when at least one tab loaded its file. It is stored without
         ' the trailing separator, which Shown adds back. Registry errors are ignored.
         If tsFaktury.Enabled OrElse tsKontrahenci.Enabled OrElse tsAsortymenty.Enabled Then
             Try
@@ -201,6 +205,7 @@ Public Class ImportFakturXLS
                     regKey = regKey.CreateSubKey("EvvoVan")
                     If regKey IsNot Nothing Then
                         regKey.SetValue("DemoXLSLastPath", fSourceFolder.TrimEnd(IO.Path.DirectorySeparatorChar))
+                        regKey.Close()
                     End If
                 End If
             Catch ex As Exception

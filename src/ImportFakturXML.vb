@@ -18,6 +18,7 @@ Public Class ImportFakturXML
             Catch
                 path = Application.StartupPath
             End Try
+            registryKey.Close()
         End If
 
         ' Forces exactly one trailing separator so the file name can be appended; an empty path

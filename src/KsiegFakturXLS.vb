@@ -43,6 +43,7 @@ Public Class KsiegFakturXLS
                 fSourceFolder = CStr(rkey.GetValue("DemoXLSLastPath", fSourceFolder))
             Catch
             End Try
+            rkey.Close()
         End If
 
         fSourceFolder = fSourceFolder.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
@@ -85,9 +86,8 @@ Public Class KsiegFakturXLS
 
 
     Private Sub grdFaktury_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles grdFaktury.RowEnter
-        ' The grid row index is used directly on tblFaktury, so grid rows are expected in table
-        ' order.
-        Dim plNrDowod As String = tblFaktury.Rows(e.RowIndex)("Numer").ToString
+        ' The number is read from the grid's own row, which follows the grid's sort order.
+        Dim plNrDowod As String = grdFaktury.Rows(e.RowIndex).Cells("Numer").Value.ToString
 
         Dim query As String = "select * from [Arkusz 1$] where [numer]='" & plNrDowod.Replace("'", "''") & "' order by [vat%]"
         Dim dtPozycje As DataTable = (New ExcelReader(fSourceFolder & CPozycjeFN)).GetDataTable(query)
@@ -132,8 +132,10 @@ Public Class KsiegFakturXLS
                 grdFaktury.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader)
 
             Catch
-                ' A read failure only marks the tab title; the tab stays enabled.
+                ' A read failure marks the tab title and disables the tab, so the table left from
+                ' an earlier folder cannot be booked.
                 tsFaktury.Text = tsFaktury.Text & " - nie mogę otworzyć"
+                tsFaktury.Enabled = False
             End Try
         End If
 
@@ -145,6 +147,7 @@ Public Class KsiegFakturXLS
                 grdKontrahenci.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader)
             Catch
                 tsKontrahenci.Text = tsKontrahenci.Text & " - nie mogę otworzyć"
+                tsKontrahenci.Enabled = False
             End Try
         End If
         ' The handler is called directly because assigning the already selected tab raises no
@@ -152,7 +155,7 @@ Public Class KsiegFakturXLS
         pageMain.SelectedTab = tsKontrahenci
         pageMain_Selected(Nothing, Nothing)
 
-        ' Saves the folder only when at least one file was found. It is stored without the
+        ' Saves the folder only when at least one file was loaded. It is stored without the
         ' trailing separator, which the Shown handler adds back. Registry errors are ignored.
         If tsFaktury.Enabled OrElse tsKontrahenci.Enabled Then
             Try
@@ -162,6 +165,7 @@ Public Class KsiegFakturXLS
                     rkey = rkey.CreateSubKey("EvvoVan")
                     If rkey IsNot Nothing Then
                         rkey.SetValue("DemoXLSLastPath", fSourceFolder.TrimEnd(IO.Path.DirectorySeparatorChar))
+                        rkey.Close()
                     End If
                 End If
             Catch ex As Exception
@@ -294,9 +298,9 @@ Public Class KsiegFakturXLS
                 ' grouping loop below depends on.
                 plNrDowod = "select * from [Arkusz 1$] where [numer]='" & plNrDowod.Replace("'", "''") & "' order by [vat%]"
                 dtPozycje = (New ExcelReader(fSourceFolder & CPozycjeFN)).GetDataTable(plNrDowod)
-                ' The first line's name becomes the entry description. A carriage return and "i
-                ' inne ..." are added when the invoice has more lines.
-                vFirstPozDesc = dtPozycje.Rows(0)("Nazwa").ToString
+                ' The first line's name becomes the entry description, left empty for an invoice
+                ' with no lines. A carriage return and "i inne ..." are added when it has more.
+                vFirstPozDesc = If(dtPozycje.Rows.Count > 0, dtPozycje.Rows(0)("Nazwa").ToString, "")
                 If dtPozycje.Rows.Count > 1 Then vFirstPozDesc = vFirstPozDesc & Chr(13) & "i inne ..."
 
                 fApi.TableInsert(vHndKsiega)

@@ -36,6 +36,7 @@ namespace EvvoVan
                     {
                         filePath = Application.StartupPath;
                     }
+                    rk.Close();
                 }
             // Leaves exactly one trailing separator so the file name can be appended, e.g.
             // C:\Data\\ becomes C:\Data\.

@@ -45,6 +45,7 @@ Public Class frmMain
 				' login. An unknown or missing value gives -1, which the next line resets to 0.
 				cbbModule.SelectedIndex = cbbModule.FindStringExact(RKey.GetValue("Module"))
 				If cbbModule.SelectedIndex < 0 Then cbbModule.SelectedIndex = 0
+				RKey.Close()
 			End If
 		Catch e1 As Exception
 			cbbModule.SelectedIndex = 0
@@ -93,15 +94,18 @@ Public Class frmMain
 					Case 0
 						Dim diag As New ImportFakturXLS(fApi)
 						Dim result = diag.ShowDialog()
+						diag.Dispose()
 					Case 1
 						Dim diag As New ImportFakturXML(fApi)
 						Dim result = diag.ShowDialog()
+						diag.Dispose()
 				End Select
 			ElseIf k.Modul = 0 Then ' Format = "Księgowanie faktur z XLSa"
 				Select Case cbbDemosList.SelectedIndex
 					Case 0
 						Dim diag As New KsiegFakturXLS(fApi)
 						Dim result = diag.ShowDialog()
+						diag.Dispose()
 				End Select
 			End If
 		Finally
@@ -144,6 +148,7 @@ Public Class frmMain
 						RKey.SetValue("Firma", edtFirma.Text)
 						RKey.SetValue("UserName", edtUserName.Text)
 						RKey.SetValue("Module", module_desc.Name)
+						RKey.Close()
 					End If
 				Catch e1 As Exception
 				End Try

@@ -40,6 +40,7 @@ Public Class XlsImportTests
                                  Assert.Equal("faktury.xls / pozycje_faktur.xls - Brak plików", tabs.TabPages(2).Text)
                                  Assert.False(tabs.TabPages(2).Enabled)
                                  Assert.Equal("kontrahenci.xls - nie mogę otworzyć", tabs.TabPages(0).Text)
+                                 Assert.False(Driver.Find(Of Button)(f, "btnImport").Enabled)
                                  Assert.Equal(3, Grid(f, "grdAsortymenty").RowCount)
                              End Sub)
             Assert.Equal(folder, Registry.CurrentUser.OpenSubKey("Software\Quarebex\EvvoVan").GetValue("DemoXLSLastPath"))
@@ -58,6 +59,10 @@ Public Class XlsImportTests
                                  Assert.Equal(1, Grid(f, "grdPozycje").RowCount)
                                  invoices.CurrentCell = invoices.Rows(0).Cells(0)
                                  Assert.Equal({"T002", "T001", "U001"}, Grid(f, "grdPozycje").Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("Indeks").Value.ToString()))
+                                 invoices.Sort(invoices.Columns("Numer"), ComponentModel.ListSortDirection.Descending)
+                                 invoices.CurrentCell = invoices.Rows(1).Cells(0)
+                                 invoices.CurrentCell = invoices.Rows(0).Cells(0)
+                                 Assert.Equal({"2/2016"}, Grid(f, "grdPozycje").Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("Numer").Value.ToString()))
                              End Sub)
             ui.Close(main)
         End Using
