@@ -35,8 +35,7 @@ Public Class frmMain
 		cbbModule.SelectedIndex = 0
 
 		Try
-			Dim RKey As RegistryKey = Registry.CurrentUser
-			RKey = RKey.OpenSubKey(CRESETKEY & "\" & CDEMOKEY)
+			Dim RKey As RegistryKey = Registry.CurrentUser.OpenSubKey(CRESETKEY & "\" & CDEMOKEY)
 
 			If RKey IsNot Nothing Then
 				edtFirma.Text = RKey.GetValue("Firma")
@@ -62,7 +61,7 @@ Public Class frmMain
 				cbbDemosList.Items.Clear()
 				cbbDemosList.Items.Add("Księgowanie faktur z XLSa")
 			Case 3
-				cbbDemosList.items.clear()
+				cbbDemosList.Items.Clear()
 				cbbDemosList.Items.Add("Import faktur z XLS")
 				cbbDemosList.Items.Add("Import faktur z XML")
 		End Select
@@ -75,7 +74,7 @@ Public Class frmMain
 		If m.Msg = WM_USER Then
 			' A WM_USER message with WParam 0 and LParam 1 runs the login button handler. Because
 			' the API is already created at that point, this logs out and shows the form again.
-			If m.WParam = CType(0, IntPtr) AndAlso m.LParam = CType(1, IntPtr) Then
+			If m.WParam = IntPtr.Zero AndAlso m.LParam = CType(1, IntPtr) Then
 				btnLogin_Click(btnLogin, Nothing)
 			End If
 		End If
@@ -93,18 +92,18 @@ Public Class frmMain
 				Select Case cbbDemosList.SelectedIndex
 					Case 0
 						Dim diag As New ImportFakturXLS(fApi)
-						Dim result = diag.ShowDialog()
+						diag.ShowDialog()
 						diag.Dispose()
 					Case 1
 						Dim diag As New ImportFakturXML(fApi)
-						Dim result = diag.ShowDialog()
+						diag.ShowDialog()
 						diag.Dispose()
 				End Select
 			ElseIf k.Modul = 0 Then ' Format = "Księgowanie faktur z XLSa"
 				Select Case cbbDemosList.SelectedIndex
 					Case 0
 						Dim diag As New KsiegFakturXLS(fApi)
-						Dim result = diag.ShowDialog()
+						diag.ShowDialog()
 						diag.Dispose()
 				End Select
 			End If
@@ -142,8 +141,7 @@ Public Class frmMain
 				Try
 					' These entries are written only after a successful login, and the password is
 					' never stored.
-					Dim RKey As RegistryKey = Registry.CurrentUser
-					RKey = RKey.CreateSubKey(CRESETKEY & "\" & CDEMOKEY)
+					Dim RKey As RegistryKey = Registry.CurrentUser.CreateSubKey(CRESETKEY & "\" & CDEMOKEY)
 					If RKey IsNot Nothing Then
 						RKey.SetValue("Firma", edtFirma.Text)
 						RKey.SetValue("UserName", edtUserName.Text)
