@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 Namespace EvvoVan
 Public Class frmMain
 
-	Public Const CRESETKEY = "Software\Quarebex"
+	Public Const CREGKEY = "Software\Quarebex"
 	Public Const CDEMOKEY = "EvvoVan"
 	Private Const WM_USER As Integer = &H400    'Hexa 0400
 
@@ -35,7 +35,7 @@ Public Class frmMain
 		cbbModule.SelectedIndex = 0
 
 		Try
-			Dim RKey As RegistryKey = Registry.CurrentUser.OpenSubKey(CRESETKEY & "\" & CDEMOKEY)
+			Dim RKey As RegistryKey = Registry.CurrentUser.OpenSubKey(CREGKEY & "\" & CDEMOKEY)
 
 			If RKey IsNot Nothing Then
 				edtFirma.Text = RKey.GetValue("Firma")
@@ -141,7 +141,7 @@ Public Class frmMain
 				Try
 					' These entries are written only after a successful login, and the password is
 					' never stored.
-					Dim RKey As RegistryKey = Registry.CurrentUser.CreateSubKey(CRESETKEY & "\" & CDEMOKEY)
+					Dim RKey As RegistryKey = Registry.CurrentUser.CreateSubKey(CREGKEY & "\" & CDEMOKEY)
 					If RKey IsNot Nothing Then
 						RKey.SetValue("Firma", edtFirma.Text)
 						RKey.SetValue("UserName", edtUserName.Text)
