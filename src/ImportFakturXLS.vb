@@ -412,7 +412,8 @@ Public Class ImportFakturXLS
                             fApi.TableCancel(hPoz)
                             Throw
                         End Try
-                    Next k : fApi.fakturyUpdateTotals()
+                    Next k
+                    fApi.fakturyUpdateTotals()
                     Dim doZaplaty As Double
                     Try
                         ' The amount already paid is Brutto minus Do zapłaty, e.g. 123.00 - 23.00

@@ -11,7 +11,7 @@ Public Class ImportFakturXML
     Private Sub btnOpenFile_Click(sender As Object, e As EventArgs) Handles btnOpenFile.Click
         Dim path As String = ""
         Dim registryKey As Microsoft.Win32.RegistryKey
-        registryKey = Registry.CurrentUser.OpenSubKey("Software\Quarebex\" + "EvvoVan")
+        registryKey = Registry.CurrentUser.OpenSubKey("Software\Quarebex\EvvoVan")
         If Not IsNothing(registryKey) Then
             Try
                 path = registryKey.GetValue("DemoXLSLastPath", "")

@@ -37,7 +37,7 @@ Public Class KsiegFakturXLS
         pageMain_Selected(Nothing, Nothing)
         fSourceFolder = Application.StartupPath
 
-        Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Quarebex\" & "EvvoVan")
+        Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Quarebex\EvvoVan")
         If (rkey IsNot Nothing) Then
             Try
                 fSourceFolder = CStr(rkey.GetValue("DemoXLSLastPath", fSourceFolder))
@@ -160,7 +160,7 @@ Public Class KsiegFakturXLS
         If tsFaktury.Enabled OrElse tsKontrahenci.Enabled Then
             Try
                 Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser
-                rkey = rkey.CreateSubKey("Software\" & "Quarebex")
+                rkey = rkey.CreateSubKey("Software\Quarebex")
                 If rkey IsNot Nothing Then
                     rkey = rkey.CreateSubKey("EvvoVan")
                     If rkey IsNot Nothing Then
@@ -301,12 +301,12 @@ Public Class KsiegFakturXLS
                 ' The first line's name becomes the entry description, left empty for an invoice
                 ' with no lines. A carriage return and "i inne ..." are added when it has more.
                 vFirstPozDesc = If(dtPozycje.Rows.Count > 0, dtPozycje.Rows(0)("Nazwa").ToString, "")
-                If dtPozycje.Rows.Count > 1 Then vFirstPozDesc = vFirstPozDesc & Chr(13) & "i inne ..."
+                If dtPozycje.Rows.Count > 1 Then vFirstPozDesc = vFirstPozDesc & vbCr & "i inne ..."
 
                 fApi.TableInsert(vHndKsiega)
                 Try
 
-                    fApi.SetTableFieldAsString(vHndKsiega, "Rodzaj", CStr(tblFaktury.Rows(plNr)("Księgowany jako".ToString)))
+                    fApi.SetTableFieldAsString(vHndKsiega, "Rodzaj", CStr(tblFaktury.Rows(plNr)("Księgowany jako")))
                     ' The register is set only under full accounting.
                     If vPelnaKsiegowosc Then fApi.SetTableLookupField(vHndKsiega, "X_IRejestr", vHndRejestrKsiegowy, "Nazwa", "Sprzedaż")
                     fApi.SetTableFieldAsString(vHndKsiega, "Nr_dowodu", tblFaktury.Rows(plNr)("Numer").ToString)
